@@ -1,0 +1,18 @@
+Namespace My
+
+    ' Starts the program: the compiler's Sub Main for MyType WindowsForms runs this
+    ' application, which opens Form1 as its main form.
+    Partial Friend Class MyApplication
+
+        Public Sub New()
+            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
+            Me.IsSingleInstance = False
+            Me.EnableVisualStyles = True
+            Me.ShutdownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+        End Sub
+
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.FloThot.Form1
+        End Sub
+    End Class
+End Namespace
