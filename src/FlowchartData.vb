@@ -72,6 +72,9 @@ Public Class Box
             Return New Rectangle(Position, Size)
         End Get
     End Property
+    Public Function Contains(pt As Point) As Boolean
+        Return Rect.Contains(pt)
+    End Function
     ' Returns the center of the box
     Public Function GetCenter() As Point
         ' Integer division rounds down, so a box 101 wide has its centre 50 from the left.
@@ -214,6 +217,20 @@ Public Class LabelItem
     End Function
     Public Function ContainsPoint(pt As Point, g As Graphics) As Boolean
         Return GetRect(g).Contains(pt)
+    End Function
+    ''' <summary>
+    ''' The label's rectangle on the canvas, measured without a form's Graphics.
+    ''' </summary>
+    <Newtonsoft.Json.JsonIgnore>
+    Public ReadOnly Property Bounds As Rectangle?
+        Get
+            Using bmp As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(bmp)
+                Return GetRect(g)
+            End Using
+        End Get
+    End Property
+    Public Function Contains(pt As Point) As Boolean
+        Return Bounds.Value.Contains(pt)
     End Function
 
 End Class

@@ -285,6 +285,7 @@ Partial Public Class Form1
         ' is missing or not a whole number, and values above 2147483 seconds overflow when
         ' multiplied.
         AutoSaveInterval = Integer.Parse(ConfigurationManager.AppSettings("AutoSaveInterval")) * 1000 ' Convert seconds to milliseconds
+        timSave.Interval = AutoSaveInterval
         DefaultColor = LoadDefaultColor()
 
 
@@ -424,13 +425,13 @@ Partial Public Class Form1
         ' 3. Align Left
         Dim alignLeftItem As New ToolStripMenuItem("Align &Left")
         alignLeftItem.Image = LoadIcon("align-left.ico")
-        AddHandler alignLeftItem.Click, AddressOf AlignLeftToolStripMenuItem_Click
+        AddHandler alignLeftItem.Click, Sub() AlignBoxTextLeft(rightClickedBox)
         boxContextMenu.Items.Add(alignLeftItem)
 
         ' 4. Align Center
         Dim alignCenterItem As New ToolStripMenuItem("Align &Center")
         alignCenterItem.Image = LoadIcon("align-center.ico")
-        AddHandler alignCenterItem.Click, AddressOf AlignCenterToolStripMenuItem_Click
+        AddHandler alignCenterItem.Click, Sub() AlignBoxTextCenter(rightClickedBox)
         boxContextMenu.Items.Add(alignCenterItem)
 
         ' 5. Delete Shape

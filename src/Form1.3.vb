@@ -436,6 +436,13 @@ Partial Public Class Form1
                 Exit Sub
             End If
 
+            ' Middle button: pan the view while it is held (MouseMove, MouseUp).
+            If e.Button = MouseButtons.Middle Then
+                isPanning = True
+                panStart = e.Location
+                Exit Sub
+            End If
+
             ' ─────────────────────────────────────────────────────────────────────────────────
             ' 2) RIGHT MOUSE BUTTON:
             ' ─────────────────────────────────────────────────────────────────────────────────

@@ -119,6 +119,7 @@ Partial Public Class Form1
     Private Sub AlignBoxTextLeft(ByVal clickedBox As Box)
         If clickedBox IsNot Nothing Then
             clickedBox.TextAlign = StringAlignment.Near
+            contentChanged = True
             Me.Invalidate() ' Refresh to show the new alignment
         End If
     End Sub
@@ -126,6 +127,7 @@ Partial Public Class Form1
     Private Sub AlignBoxTextCenter(ByVal clickedBox As Box)
         If clickedBox IsNot Nothing Then
             clickedBox.TextAlign = StringAlignment.Center
+            contentChanged = True
             Me.Invalidate() ' Refresh to show the new alignment
         End If
     End Sub
@@ -289,6 +291,7 @@ Partial Public Class Form1
                             If newBoxBaseIndex.ContainsKey(fi) AndAlso newBoxBaseIndex.ContainsKey(ti) Then
                                 Dim conn = New Connection(newBoxBaseIndex(fi), newBoxBaseIndex(ti), boxes)
                                 conn.Color = Color.FromName(obj("Color").ToString())
+                                conn.Style = obj("Style").ToObject(Of ConnectorStyle)()
                                 connections.Add(conn)
                             End If
                         Next
