@@ -192,14 +192,27 @@ Partial Public Class Form1
     End Sub
 
     Private Sub PasteImageToolStripMenuItem_Click(sender As Object, e As EventArgs)
-        Dim img As Image = If(Clipboard.ContainsImage(), Clipboard.GetImage(), Nothing)
+        Dim img As Image = Nothing
+        Try
+            If Clipboard.ContainsImage() Then img = Clipboard.GetImage()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Paste Image", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End Try
         If img Is Nothing Then
             MessageBox.Show("There is no image on the clipboard.", "Paste Image", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If
+        AddImageBox(img, lastContextClickPos)
+    End Sub
+
+    ''' <summary>
+    ''' A box sized to the image that holds it as base64 PNG.
+    ''' </summary>
+    Private Sub AddImageBox(img As Image, pt As Point)
         Using ms As New MemoryStream()
             img.Save(ms, ImageFormat.Png)
-            AddShape(New Box(lastContextClickPos, img.Size, "", ShapeType.Rectangle) With {.ImageData = Convert.ToBase64String(ms.ToArray())})
+            AddShape(New Box(pt, img.Size, "", ShapeType.Rectangle) With {.ImageData = Convert.ToBase64String(ms.ToArray())})
         End Using
     End Sub
 
@@ -540,15 +553,18 @@ Partial Public Class Form1
         Invalidate()
     End Sub
 
-    ''' <summary>
-    ''' Draws the whole diagram, as Form1_Paint does, onto a bitmap just large enough for it and
-    ''' puts that on the clipboard.
-    ''' </summary>
     Private Sub CopyFlowchartToClipboard()
         If boxes.Count = 0 AndAlso labels.Count = 0 Then
             MessageBox.Show("The diagram is empty.", "Copy to Clipboard", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If
+        Clipboard.SetImage(DrawFlowchartImage())
+    End Sub
+
+    ''' <summary>
+    ''' The whole diagram, drawn as Form1_Paint draws it, on a bitmap just large enough for it.
+    ''' </summary>
+    Private Function DrawFlowchartImage() As Bitmap
         Dim rects = boxes.Select(Function(b) b.Rect).Concat(labels.Select(Function(l) l.Bounds.Value)).
             Concat(boxes.Where(Function(b) b.Shape = ShapeType.Polygon).SelectMany(Function(b) b.GetPolygonPoints()).Select(Function(p) New Rectangle(p, New Size(1, 1))))
         Dim bounds = rects.Aggregate(Function(a, b) Rectangle.Union(a, b))
@@ -573,8 +589,8 @@ Partial Public Class Form1
             selectedBoxes = savedBoxes
             selectedLabels = savedLabels
         End Try
-        Clipboard.SetImage(bmp)
-    End Sub
+        Return bmp
+    End Function
 
     '##########################################################################################################
     '‼ SEND TO POWER POINT
