@@ -48,7 +48,7 @@ Public Class FileTests
 
     <Fact>
     Public Sub ReloadRereadsTheSavedFile()
-        Dim file = Sample.File()
+        Dim file = Sample.NewFile()
         Run(f, "LoadFlowchart", file)
         Run(f, "AddBoxAtMouse", New Point(0, 0))
         Item("ReloadToolStripMenuItem").PerformClick()
@@ -57,7 +57,7 @@ Public Class FileTests
 
     <Fact>
     Public Sub UnreadableFileOrNoFileLeavesTheCanvasAsItWas()
-        Run(f, "LoadFlowchart", Sample.File())
+        Run(f, "LoadFlowchart", Sample.NewFile())
         Dim broken = TempFile("broken.fjson")
         IO.File.WriteAllText(broken, "{ not json")
         Assert.Equal("Open", Answering("OK", Sub() Run(f, "LoadFlowchart", broken)))
@@ -81,7 +81,7 @@ Public Class FileTests
         End Using
         ' New asks first about the unsaved delete; Erase All does not.
         For Each menu In {"NewToolStripMenuItem", "EraseAllToolStripMenuItem"}
-            Run(f, "LoadFlowchart", Sample.File())
+            Run(f, "LoadFlowchart", Sample.NewFile())
             SetField(f, "gBgImg", background)
             Key(f, Keys.Delete, 70, 80)
             Assert.Equal(If(menu = "NewToolStripMenuItem", "Unsaved Changes", Nothing), Answering("No", Sub() Item(menu).PerformClick()))
@@ -114,7 +114,7 @@ Public Class FileTests
 
     <Fact>
     Public Sub DeleteKeyAndCtrlZBringBackABoxWithItsConnections()
-        Run(f, "LoadFlowchart", Sample.File())
+        Run(f, "LoadFlowchart", Sample.NewFile())
         ' The sample's pan is (10, 20): "End" is at (300, 200) on the canvas.
         Key(f, Keys.Delete, 350, 250)
         Assert.Equal({"Start"}, Boxes(f).Select(Function(b) b.Text))
@@ -137,7 +137,7 @@ Public Class FileTests
         Run(f, "timSave_Tick", tim, EventArgs.Empty)
         Assert.StartsWith("⚠️ For auto save", DirectCast(Field(f, "ToolStripStatusLabel1"), ToolStripStatusLabel).Text)
 
-        Dim file = Sample.File()
+        Dim file = Sample.NewFile()
         Run(f, "LoadFlowchart", file)
         Run(f, "AddBoxAtMouse", New Point(0, 0))
         Run(f, "timSave_Tick", tim, EventArgs.Empty)

@@ -3,7 +3,7 @@ Imports FloThot
 Public Class StartTests
     <Fact>
     Public Sub StartCommandOpensTheFileGivenAsArgument()
-        Dim diagram = Sample.File()
+        Dim diagram = Sample.NewFile()
         Dim config = TempFile("start-config")
         Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FloThot.exe")
         Dim psi As New ProcessStartInfo("mono", $"""{exe}"" ""{diagram}""") With {.UseShellExecute = False, .RedirectStandardError = True}

@@ -167,7 +167,7 @@ Public Module Sample
         """Connections"":[{""FromIndex"":0,""ToIndex"":1}]," &
         """Labels"":[{""Position"":""100, 300"",""Text"":""a note"",""FontSize"":14}]}"
 
-    Public Function File() As String
+    Public Function NewFile() As String
         Dim p = TempFile(Guid.NewGuid().ToString("N") & ".fjson")
         IO.File.WriteAllText(p, Json)
         Return p
