@@ -128,6 +128,13 @@ Public Class CanvasTests
         Run(tb, "OnKeyDown", New KeyEventArgs(Keys.Escape))
         Assert.Equal("label", Labels(f)(0).Text)
         Assert.Null(Field(f, "editingLabelTextBox"))
+
+        ' Leaving the TextBox keeps what was typed.
+        Key(f, Keys.F2, 105, 305)
+        tb = DirectCast(Field(f, "editingLabelTextBox"), TextBox)
+        tb.Text = "renamed"
+        Run(tb, "OnLeave", EventArgs.Empty)
+        Assert.Equal("renamed", Labels(f)(0).Text)
     End Sub
 
     <Fact>

@@ -7,12 +7,17 @@ Public Class FileTests
         Return DirectCast(Field(f, name), ToolStripMenuItem)
     End Function
 
+    Private Shared Function ImageFile(name As String) As String
+        Dim file = TempFile(name)
+        Using bmp As New Bitmap(8, 8)
+            bmp.Save(file)
+        End Using
+        Return file
+    End Function
+
     <Fact>
     Public Sub SaveThenLoadKeepsTheDiagram()
-        Dim background = TempFile("bg.png")
-        Using bmp As New Bitmap(8, 8)
-            bmp.Save(background)
-        End Using
+        Dim background = ImageFile("bg.png")
         Dim a As New Box(New Point(10, 20), "first")
         Dim poly As New Box(New Point(200, 40), New Size(100, 100), "poly", ShapeType.Polygon)
         poly.PolygonPoints = poly.GetPolygonPoints()
@@ -74,11 +79,17 @@ Public Class FileTests
     End Sub
 
     <Fact>
+    Public Sub SaveThatCannotWriteShowsAMessageAndKeepsTheChangesUnsaved()
+        Run(f, "AddBoxAtMouse", New Point(0, 0))
+        Dim file = TempFile(Path.Combine("no such folder", "x.fjson"))
+        Assert.Equal("Save", Answering("OK", Sub() Run(f, "SaveFlowchart", file)))
+        Assert.True(CBool(Field(f, "contentChanged")))
+        Assert.Null(Field(f, "currentFilePath"))
+    End Sub
+
+    <Fact>
     Public Sub NewAndEraseAllEmptyTheCanvas()
-        Dim background = TempFile("bg2.png")
-        Using bmp As New Bitmap(8, 8)
-            bmp.Save(background)
-        End Using
+        Dim background = ImageFile("bg2.png")
         ' New asks first about the unsaved delete; Erase All does not.
         For Each menu In {"NewToolStripMenuItem", "EraseAllToolStripMenuItem"}
             Run(f, "LoadFlowchart", Sample.NewFile())
