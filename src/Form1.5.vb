@@ -373,19 +373,19 @@ Partial Public Class Form1
         SetConnectionStyle(ConnectorStyle.StraightNoArrow)
     End Sub
 
-    Private Sub SetConnectionThickness(thickness As Single)
+    Private Sub ChangeConnectionThickness(delta As Single)
         If rightClickedConnection Is Nothing Then Return
-        rightClickedConnection.Thickness = Math.Max(1.0F, thickness)
+        rightClickedConnection.Thickness = Math.Max(1.0F, rightClickedConnection.Thickness + delta)
         contentChanged = True
         Invalidate()
     End Sub
 
     Private Sub IncreaseConnectionThickness(sender As Object, e As EventArgs)
-        If rightClickedConnection IsNot Nothing Then SetConnectionThickness(rightClickedConnection.Thickness + 1)
+        ChangeConnectionThickness(1)
     End Sub
 
     Private Sub DecreaseConnectionThickness(sender As Object, e As EventArgs)
-        If rightClickedConnection IsNot Nothing Then SetConnectionThickness(rightClickedConnection.Thickness - 1)
+        ChangeConnectionThickness(-1)
     End Sub
 
     Private Sub DeleteSelectedLabel(sender As Object, e As EventArgs)
@@ -405,19 +405,19 @@ Partial Public Class Form1
         Invalidate()
     End Sub
 
-    Private Sub SetLabelFontSize(size As Single)
+    Private Sub ChangeLabelFontSize(delta As Single)
         If rightClickedLabel Is Nothing Then Return
-        rightClickedLabel.FontSize = Math.Max(minLabelFontSize, size)
+        rightClickedLabel.FontSize = Math.Max(minLabelFontSize, rightClickedLabel.FontSize + delta)
         contentChanged = True
         Invalidate()
     End Sub
 
     Private Sub IncreaseLabelFontSize(sender As Object, e As EventArgs)
-        If rightClickedLabel IsNot Nothing Then SetLabelFontSize(rightClickedLabel.FontSize + labelFontStep)
+        ChangeLabelFontSize(labelFontStep)
     End Sub
 
     Private Sub DecreaseLabelFontSize(sender As Object, e As EventArgs)
-        If rightClickedLabel IsNot Nothing Then SetLabelFontSize(rightClickedLabel.FontSize - labelFontStep)
+        ChangeLabelFontSize(-labelFontStep)
     End Sub
 
     '##########################################################################################################
