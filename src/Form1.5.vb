@@ -232,7 +232,9 @@ Partial Public Class Form1
         Dim tb As New TextBox With {
             .Text = If(box IsNot Nothing, box.Text, lbl.Text),
             .Bounds = New Rectangle(CInt(r.X * zoomFactor), CInt(r.Y * zoomFactor), Math.Max(CInt(r.Width * zoomFactor), 100), CInt(r.Height * zoomFactor))}
-        If box IsNot Nothing Then editingTextBox = tb Else editingLabelTextBox = tb
+        ' editingTextBox is whatever edit is in progress; a label's stays in editingLabelTextBox too.
+        editingTextBox = tb
+        If box Is Nothing Then editingLabelTextBox = tb
 
         Dim finished As Boolean = False
         Dim finish = Sub(commit As Boolean)
@@ -247,6 +249,8 @@ Partial Public Class Form1
                          editingLabelTextBox = Nothing
                          Controls.Remove(tb)
                          tb.Dispose()
+                         ' The removed TextBox held the focus; the form takes it back for its keys.
+                         Focus()
                          Invalidate()
                      End Sub
         AddHandler tb.KeyDown, Sub(s As Object, ev As KeyEventArgs)

@@ -138,6 +138,20 @@ Public Class CanvasTests
     End Sub
 
     <Fact>
+    Public Sub AnEndedEditGivesTheFormTheKeysAndALabelEditKeepsDeleteAndInsert()
+        Boxes(f).Add(New Box(New Point(100, 100), "box"))
+        Labels(f).Add(New LabelItem(New Point(100, 300), "label"))
+        Key(f, Keys.F2, 150, 130)
+        Run(Field(f, "editingTextBox"), "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Assert.True(f.ContainsFocus)
+
+        Key(f, Keys.F2, 105, 305)
+        Key(f, Keys.Delete, 150, 130)
+        Key(f, Keys.Insert, 400, 400)
+        Assert.Equal({"box"}, Boxes(f).Select(Function(b) b.Text))
+    End Sub
+
+    <Fact>
     Public Sub RubberBandSelectsAGroupThatMovesTogether()
         Boxes(f).AddRange({New Box(New Point(100, 100), "a"), New Box(New Point(300, 100), "b"), New Box(New Point(600, 400), "out")})
         Labels(f).Add(New LabelItem(New Point(200, 250), "l"))
