@@ -128,6 +128,7 @@ Friend Module Arrange
     Public Sub AutoArrangeHierarchical(boxes As List(Of Box), childrenMap As Dictionary(Of Box, List(Of Box)), canvasWidth As Integer, canvasHeight As Integer, Optional hSpacing As Integer = 50, Optional vSpacing As Integer = 80)
         If boxes Is Nothing OrElse boxes.Count = 0 Then Return
         SaveSnapshot(boxes)
+        RemoveCycles(boxes, childrenMap)
 
         Dim allChildren = childrenMap.Values.SelectMany(Function(c) c).Distinct().ToList()
         ' Roots are boxes that are nobody's child; if every box is a child, nothing is laid out
@@ -149,9 +150,9 @@ Friend Module Arrange
     Private Sub LayoutNode(node As Box, x As Integer, y As Integer, childrenMap As Dictionary(Of Box, List(Of Box)), hSpacing As Integer, vSpacing As Integer)
         MoveBoxPreservePolygon(node, New Point(x, y))
 
-        ' childrenMap must be acyclic here and in GetSubtreeWidth, as neither tracks visited nodes
-        ' and a cycle recurses without end. A box listed under two parents is placed twice and
-        ' keeps the last position.
+        ' childrenMap is acyclic here and in GetSubtreeWidth, as RemoveCycles ran first; neither
+        ' tracks visited nodes. A box listed under two parents is placed twice and keeps the last
+        ' position.
         If childrenMap.ContainsKey(node) AndAlso childrenMap(node).Count > 0 Then
             Dim totalWidth As Integer = childrenMap(node).Sum(Function(c) GetSubtreeWidth(c, childrenMap, hSpacing)) + hSpacing * (childrenMap(node).Count - 1)
             ' Child slots are centred on x, the parent's left edge. Example: two leaf children 100
@@ -184,6 +185,7 @@ Friend Module Arrange
     Public Sub AutoArrangeHierarchicalLeftToRight(boxes As List(Of Box), childrenMap As Dictionary(Of Box, List(Of Box)), canvasWidth As Integer, canvasHeight As Integer, Optional hSpacing As Integer = 80, Optional vSpacing As Integer = 50)
         If boxes Is Nothing OrElse boxes.Count = 0 Then Return
         SaveSnapshot(boxes)
+        RemoveCycles(boxes, childrenMap)
 
         Dim allChildren = childrenMap.Values.SelectMany(Function(c) c).Distinct().ToList()
         Dim roots = boxes.Except(allChildren).ToList()

@@ -82,6 +82,17 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
+    Public Sub ArrangeHierarchyLaysOutADiagramWithALoop()
+        Dim a As New Box(New Point(0, 0), "a"), b As New Box(New Point(300, 300), "b"), d As New Box(New Point(600, 0), "d")
+        Boxes(f).AddRange({a, b, d})
+        Connections(f).AddRange({New Connection(a, b, Boxes(f)), New Connection(b, d, Boxes(f)), New Connection(d, b, Boxes(f))})
+        Click("AutoArrangeHierarchyToolStripMenuItem")
+        Assert.Equal({a.Position.Y + 140, a.Position.Y + 280}, {b.Position.Y, d.Position.Y})
+        Click("AutoArrangeHierarchyLRToolStripMenuItem")
+        Assert.Equal({a.Position.X + 180, a.Position.X + 360}, {b.Position.X, d.Position.X})
+    End Sub
+
+    <Fact>
     Public Sub DiagramImageCoversTheWholeDiagram()
         Assert.Equal("Copy to Clipboard", Answering("OK", Sub() Click("CopyToClipboardToolStripMenuItem")))
         Run(f, "LoadFlowchart", Sample.NewFile())
