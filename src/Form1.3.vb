@@ -464,9 +464,7 @@ Partial Public Class Form1
 
                 ' Then check connections
                 For Each conn As Connection In connections
-                    ' Connections are hit-tested against the line between box centres, not the
-                    ' edge points used for drawing.
-                    If GraphicsHelper.IsPointNearConnection(conn, logicalPt, conn.From.GetCenter(), conn.To.GetCenter()) Then
+                    If GraphicsHelper.IsPointNearConnection(conn, logicalPt, GraphicsHelper.GetBoxEdgePoint(conn.From, conn.To.GetCenter()), GraphicsHelper.GetBoxEdgePoint(conn.To, conn.From.GetCenter())) Then
                         rightClickedConnection = conn
                         connectionContextMenu.Show(Me, e.Location)
                         Exit Sub

@@ -20,8 +20,8 @@ Public Class MenuTests
             Assert.Same(Boxes(f)(0), Field(f, "rightClickedBox"))
             Assert.True(Menu("boxContextMenu").Visible)
             Menu("boxContextMenu").Close()
-            ' Connectors are hit along the line between the box centres, (100, 90) to (340, 240)
-            ' on the canvas, which the sample's pan moves by (10, 20).
+            ' The connector runs between the boxes' edges, along the line from (100, 90) to
+            ' (340, 240) on the canvas, which the sample's pan moves by (10, 20).
             Mouse(f, "Form1_MouseDown", MouseButtons.Right, 230, 185)
             Assert.Same(Connections(f)(0), Field(f, "rightClickedConnection"))
             Menu("connectionContextMenu").Close()
@@ -29,6 +29,18 @@ Public Class MenuTests
             Assert.Same(Labels(f)(0), Field(f, "rightClickedLabel"))
             Menu("labelContextMenu").Close()
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ShiftRightClickFindsACurvedConnectorWhereItIsDrawn()
+        Boxes(f).AddRange({New Box(New Point(0, 0), "a"), New Box(New Point(400, 0), "b")})
+        Connections(f).Add(New Connection(Boxes(f)(0), Boxes(f)(1), Boxes(f)) With {.Style = ConnectorStyle.Curved})
+        ' Drawn from the edges (100, 30) and (400, 30), the curve bulges down to (250, 86).
+        Using Holding(Keys.ShiftKey)
+            Mouse(f, "Form1_MouseDown", MouseButtons.Right, 250, 86)
+        End Using
+        Assert.Same(Connections(f)(0), Field(f, "rightClickedConnection"))
+        Menu("connectionContextMenu").Close()
     End Sub
 
     <Fact>
