@@ -290,7 +290,7 @@ Partial Public Class Form1
                             ' rather than attached to the wrong box.
                             If newBoxBaseIndex.ContainsKey(fi) AndAlso newBoxBaseIndex.ContainsKey(ti) Then
                                 Dim conn = New Connection(newBoxBaseIndex(fi), newBoxBaseIndex(ti), boxes)
-                                conn.Color = Color.FromName(obj("Color").ToString())
+                                conn.Color = obj("Color").ToObject(Of Color)()
                                 conn.Style = obj("Style").ToObject(Of ConnectorStyle)()
                                 connections.Add(conn)
                             End If

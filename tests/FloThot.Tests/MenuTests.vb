@@ -141,6 +141,7 @@ Public Class MenuTests
     Public Sub CutCopyAndPasteKeepConnectorsAndTheirStyle()
         Run(f, "LoadFlowchart", Sample.NewFile())
         Connections(f)(0).Style = ConnectorStyle.Curved
+        Connections(f)(0).Color = Color.FromArgb(200, 30, 30)
         SetField(f, "selectedBoxes", New List(Of Box)(Boxes(f)))
         DirectCast(Field(f, "CopyToolStripMenuItem"), ToolStripMenuItem).PerformClick()
         DirectCast(Field(f, "PasteToolStripMenuItem"), ToolStripMenuItem).PerformClick()
@@ -149,6 +150,7 @@ Public Class MenuTests
         Assert.Same(Boxes(f)(2), pasted.From)
         Assert.Same(Boxes(f)(3), pasted.To)
         Assert.Equal(ConnectorStyle.Curved, pasted.Style)
+        Assert.Equal(Color.FromArgb(200, 30, 30).ToArgb(), pasted.Color.ToArgb())
 
         DirectCast(Field(f, "CutToolStripMenuItem"), ToolStripMenuItem).PerformClick()
         Assert.Equal({"Start", "End"}, Boxes(f).Select(Function(b) b.Text))
