@@ -108,6 +108,7 @@ Partial Public Class Form1
 
             ' Remove the box and its connections
             boxes.Remove(clickedBox)
+            selectedBoxes.Remove(clickedBox)
             ' Uses the same predicate as the list saved for undo, so exactly the saved connections
             ' are removed.
             connections.RemoveAll(Function(c) c.From Is clickedBox OrElse c.To Is clickedBox)

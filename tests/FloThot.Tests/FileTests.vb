@@ -126,9 +126,12 @@ Public Class FileTests
     <Fact>
     Public Sub DeleteKeyAndCtrlZBringBackABoxWithItsConnections()
         Run(f, "LoadFlowchart", Sample.NewFile())
+        Dim selected = DirectCast(Field(f, "selectedBoxes"), List(Of Box))
+        selected.AddRange(Boxes(f))
         ' The sample's pan is (10, 20): "End" is at (300, 200) on the canvas.
         Key(f, Keys.Delete, 350, 250)
         Assert.Equal({"Start"}, Boxes(f).Select(Function(b) b.Text))
+        Assert.Equal({"Start"}, selected.Select(Function(b) b.Text))
         Assert.Empty(Connections(f))
 
         Key(f, Keys.Control Or Keys.Z)
