@@ -44,8 +44,12 @@ Partial Public Class Form1
             panOffset = New Point(data.Meta.LastPanX, data.Meta.LastPanY)
             If Not String.IsNullOrEmpty(data.Meta.BgImg) AndAlso File.Exists(data.Meta.BgImg) Then
                 gBgImg = data.Meta.BgImg
-                BackgroundImage = Image.FromFile(gBgImg)
-                BackgroundImageLayout = bgLayout
+                Try
+                    BackgroundImage = Image.FromFile(gBgImg)
+                    BackgroundImageLayout = bgLayout
+                Catch ex As Exception
+                    MessageBox.Show("Unable to open the background image " & gBgImg & ": " & ex.Message, "Open", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End Try
             End If
             If data.Meta.Fwidth > 0 AndAlso data.Meta.Fheight > 0 Then
                 Size = New Size(data.Meta.Fwidth, data.Meta.Fheight)

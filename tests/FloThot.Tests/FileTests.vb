@@ -79,6 +79,21 @@ Public Class FileTests
     End Sub
 
     <Fact>
+    Public Sub UnreadableBackgroundImageIsReportedAndTheDiagramStillOpens()
+        Dim notAnImage = TempFile("not-an-image.png")
+        IO.File.WriteAllText(notAnImage, "text")
+        Dim file = TempFile("bad-background.fjson")
+        Run(f, "AddBoxAtMouse", New Point(0, 0))
+        SetField(f, "gBgImg", notAnImage)
+        Run(f, "SaveFlowchart", file)
+
+        Assert.Equal("Open", Answering("OK", Sub() Run(f, "LoadFlowchart", file)))
+        Assert.Single(Boxes(f))
+        Assert.Null(f.BackgroundImage)
+        Assert.Equal("FloThot [" & file & "]", f.Text)
+    End Sub
+
+    <Fact>
     Public Sub SaveThatCannotWriteShowsAMessageAndKeepsTheChangesUnsaved()
         Run(f, "AddBoxAtMouse", New Point(0, 0))
         Dim file = TempFile(Path.Combine("no such folder", "x.fjson"))
