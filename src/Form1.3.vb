@@ -237,6 +237,7 @@ Partial Public Class Form1
                 Next
 
                 moveStart = logical
+                contentChanged = True
                 Me.Invalidate()
                 Exit Sub
             End If
@@ -292,6 +293,7 @@ Partial Public Class Form1
                     resizingBox.Size = r.Size
                 End If
 
+                contentChanged = True
                 Me.Invalidate()
                 Exit Sub
             End If
@@ -313,6 +315,7 @@ Partial Public Class Form1
                     draggingBox.OffsetPolygon(dx, dy)       ' translate polygon points
                 End If
 
+                contentChanged = True
                 Me.Invalidate()
                 Exit Sub
             End If
@@ -329,6 +332,7 @@ Partial Public Class Form1
                 ' dragLabelOffset keeps the grab point under the cursor, as it does for box
                 ' dragging.
                 draggingLabel.Position = New Point(logical.X - dragLabelOffset.X, logical.Y - dragLabelOffset.Y)
+                contentChanged = True
                 Me.Invalidate()
                 Exit Sub
             End If
@@ -821,6 +825,7 @@ Partial Public Class Form1
                         selectedBoxes,
                         boxes)
         Arrange.SnapToGrid(targets, 20)
+        contentChanged = True
         Invalidate()
     End Sub
 
@@ -830,6 +835,7 @@ Partial Public Class Form1
                         selectedBoxes,
                         boxes)
         Arrange.DistributeHorizontally(targets)
+        contentChanged = True
         Invalidate()
     End Sub
 
@@ -839,6 +845,7 @@ Partial Public Class Form1
                         selectedBoxes,
                         boxes)
         Arrange.DistributeVertically(targets)
+        contentChanged = True
         Invalidate()
     End Sub
 
@@ -848,6 +855,7 @@ Partial Public Class Form1
                         selectedBoxes,
                         boxes)
         Arrange.AlignTop(targets)
+        contentChanged = True
         Invalidate()
     End Sub
 
@@ -857,6 +865,7 @@ Partial Public Class Form1
                         selectedBoxes,
                         boxes)
         Arrange.AlignMiddle(targets)
+        contentChanged = True
         Invalidate()
     End Sub
 
@@ -878,11 +887,13 @@ Partial Public Class Form1
                               Me.ClientSize.Height,
                               50,
                               80)
+        contentChanged = True
         Invalidate()
     End Sub
 
     Private Sub UndoArrangeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UndoArrangeToolStripMenuItem.Click
         Arrange.UndoAutoArrange()
+        contentChanged = True
         Me.Invalidate()
     End Sub
 
@@ -892,6 +903,7 @@ Partial Public Class Form1
                         selectedBoxes,
                         boxes)
         Arrange.AlignLeft(targets)
+        contentChanged = True
         Invalidate()
     End Sub
 

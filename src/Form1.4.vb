@@ -15,6 +15,7 @@ Partial Public Class Form1
 
     Private Sub AutoArrangeMindMapToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AutoArrangeMindMapToolStripMenuItem.Click
         Arrange.SafeAutoArrangeMindMap(boxes, connections, 200, 8) ' layouts with safe spacing
+        contentChanged = True
         Invalidate()  ' redraw
     End Sub
     Private Sub TabbedTextToDiagramToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TabbedTextToDiagramToolStripMenuItem.Click
@@ -23,6 +24,7 @@ Partial Public Class Form1
 
     Private Sub FixOverlappingToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FixOverlappingToolStripMenuItem.Click
         Arrange.ResolveOverlaps(boxes, 15, 1000) ' run collision avoidance
+        contentChanged = True
         Invalidate()   ' redraw
     End Sub
 
@@ -38,6 +40,7 @@ Partial Public Class Form1
         Next
 
         Arrange.AutoArrangeHierarchicalLeftToRight(boxes, children, Me.ClientSize.Width, Me.ClientSize.Height, 80, 50)
+        contentChanged = True
         Invalidate()
     End Sub
 

@@ -80,6 +80,7 @@ Public Class CanvasTests
         Mouse(f, "Form1_MouseMove", MouseButtons.Left, 170, 160)
         Mouse(f, "Form1_MouseUp", MouseButtons.Left, 170, 160)
         Assert.Equal(New Point(120, 130), Boxes(f)(0).Position)
+        Assert.True(CBool(Field(f, "contentChanged")))
 
         Mouse(f, "Form1_MouseDown", MouseButtons.Left, 350, 150)
         Mouse(f, "Form1_MouseMove", MouseButtons.Left, 360, 150)
@@ -88,10 +89,12 @@ Public Class CanvasTests
         Assert.Equal(New Point(firstPoint.X + 10, firstPoint.Y), poly.PolygonPoints(0))
 
         ' The bottom-right handle of the first box.
+        SetField(f, "contentChanged", False)
         Mouse(f, "Form1_MouseDown", MouseButtons.Left, 215, 185)
         Mouse(f, "Form1_MouseMove", MouseButtons.Left, 260, 230)
         Mouse(f, "Form1_MouseUp", MouseButtons.Left, 260, 230)
         Assert.Equal(New Rectangle(120, 130, 140, 100), Boxes(f)(0).Rect)
+        Assert.True(CBool(Field(f, "contentChanged")))
     End Sub
 
     <Fact>
@@ -166,6 +169,7 @@ Public Class CanvasTests
         Mouse(f, "Form1_MouseUp", MouseButtons.Left, 360, 150)
         Assert.Equal({New Point(110, 120), New Point(310, 120), New Point(600, 400)}, Boxes(f).Select(Function(b) b.Position))
         Assert.Equal(New Point(210, 270), Labels(f)(0).Position)
+        Assert.True(CBool(Field(f, "contentChanged")))
     End Sub
 
     <Fact>

@@ -74,6 +74,7 @@ Public Class ToolsTests
         Boxes(f).AddRange({root, a, b})
         Connections(f).AddRange({New Connection(root, a, Boxes(f)), New Connection(root, b, Boxes(f))})
         Click("AutoArrangeHierarchyToolStripMenuItem")
+        Assert.True(CBool(Field(f, "contentChanged")))
         Assert.Equal(root.Position.Y + 60 + 80, a.Position.Y)
         Assert.Equal(a.Position.Y, b.Position.Y)
         Assert.True(a.Position.X < b.Position.X)
