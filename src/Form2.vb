@@ -73,9 +73,10 @@ Public Class Form2
             snapped.Y = last.Y
         Else
             Dim angle = Math.Atan2(dy, dx) * 180.0 / Math.PI
-            ' Mod keeps the sign of the angle, so Abs also covers the negative angles from Atan2.
-            ' A match puts the point on a 45 degree line from the last point.
-            If Math.Abs(angle Mod 90) < 10 OrElse Math.Abs((angle - 45) Mod 90) < 10 Then
+            ' Abs folds the negative angles from Atan2 onto 0 to 180, and Mod 90 puts each
+            ' diagonal at 45. Within 10 degrees of a diagonal, the point goes onto that 45 degree
+            ' line from the last point; nearly level or upright directions are left as they are.
+            If Math.Abs(Math.Abs(angle) Mod 90 - 45) < 10 Then
                 Dim distance = Math.Sqrt(dx * dx + dy * dy)
                 ' Example: dx 30, dy 28 gives a distance of about 41.0, and 41.0 / √2 rounds to
                 ' 29, so the offset becomes (29, 29).

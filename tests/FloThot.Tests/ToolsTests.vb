@@ -142,7 +142,9 @@ Public Class ToolsTests
         Click("DrawCustomShapeToolStripMenuItem")
         Dim creator = Application.OpenForms.OfType(Of Form2)().Single()
         Try
-            For Each p In {New Point(50, 50), New Point(250, 70), New Point(120, 300)}
+            ' (250, 70) is nearly level with the point before it and stays where it was clicked;
+            ' (160, 266) is 40 degrees up from (120, 300) and goes onto the diagonal.
+            For Each p In {New Point(50, 50), New Point(250, 70), New Point(120, 300), New Point(160, 266)}
                 Run(creator, "Form2_MouseDown", creator, New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
                 Run(creator, "Form2_MouseUp", creator, New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
             Next
@@ -154,7 +156,7 @@ Public Class ToolsTests
         Click("PasteToolStripMenuItem")
         Dim b = Boxes(f).Single()
         Assert.Equal(ShapeType.Polygon, b.Shape)
-        Assert.Equal(3, b.PolygonPoints.Count)
+        Assert.Equal({New Point(400, 300), New Point(600, 320), New Point(470, 550), New Point(507, 513)}, b.PolygonPoints)
         Assert.Equal(New Point(400, 300), b.Position)
     End Sub
 
