@@ -175,7 +175,7 @@ Partial Public Class Form1
                     Dim exportData = New With {
                     .Boxes = selectedBoxes,
                     .Labels = selectedLabels,
-                    .Connections = connections.Where(Function(c) selectedBoxes.Contains(c.From) AndAlso selectedBoxes.Contains(c.To)).Select(Function(c) New With {.FromIndex = selectedBoxes.IndexOf(c.From), .ToIndex = selectedBoxes.IndexOf(c.To), .Color = c.Color, .Style = c.Style}).ToList()
+                    .Connections = connections.Where(Function(c) selectedBoxes.Contains(c.From) AndAlso selectedBoxes.Contains(c.To)).Select(Function(c) New With {.FromIndex = selectedBoxes.IndexOf(c.From), .ToIndex = selectedBoxes.IndexOf(c.To), .Color = c.Color, .Style = c.Style, .Thickness = c.Thickness}).ToList()
                 }
 
                     ' Copy and cut both place the same JSON on the clipboard. Cut then removes the
@@ -293,6 +293,7 @@ Partial Public Class Form1
                                 Dim conn = New Connection(newBoxBaseIndex(fi), newBoxBaseIndex(ti), boxes)
                                 conn.Color = obj("Color").ToObject(Of Color)()
                                 conn.Style = obj("Style").ToObject(Of ConnectorStyle)()
+                                conn.Thickness = obj("Thickness").ToObject(Of Single)()
                                 connections.Add(conn)
                             End If
                         Next

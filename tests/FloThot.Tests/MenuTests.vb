@@ -142,6 +142,7 @@ Public Class MenuTests
         Run(f, "LoadFlowchart", Sample.NewFile())
         Connections(f)(0).Style = ConnectorStyle.Curved
         Connections(f)(0).Color = Color.FromArgb(200, 30, 30)
+        Connections(f)(0).Thickness = 5
         SetField(f, "selectedBoxes", New List(Of Box)(Boxes(f)))
         DirectCast(Field(f, "CopyToolStripMenuItem"), ToolStripMenuItem).PerformClick()
         DirectCast(Field(f, "PasteToolStripMenuItem"), ToolStripMenuItem).PerformClick()
@@ -151,6 +152,7 @@ Public Class MenuTests
         Assert.Same(Boxes(f)(3), pasted.To)
         Assert.Equal(ConnectorStyle.Curved, pasted.Style)
         Assert.Equal(Color.FromArgb(200, 30, 30).ToArgb(), pasted.Color.ToArgb())
+        Assert.Equal(5.0F, pasted.Thickness)
 
         DirectCast(Field(f, "CutToolStripMenuItem"), ToolStripMenuItem).PerformClick()
         Assert.Equal({"Start", "End"}, Boxes(f).Select(Function(b) b.Text))
