@@ -183,7 +183,7 @@ Partial Public Class Form1
                     Clipboard.SetText(JsonConvert.SerializeObject(exportData, Formatting.Indented))
 
                     ' If cutting, delete selected items
-                    If action = "cut" Then
+                    If actionType = "cut" Then
                         ' Loops over a copy of the selection. Each box's connections go with it,
                         ' because a connection cannot point to a box that is gone.
                         For Each b In selectedBoxes.ToList()
