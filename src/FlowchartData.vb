@@ -39,9 +39,8 @@ Public Class Box
                 Return Nothing
             End If
             Dim bytes As Byte() = Convert.FromBase64String(ImageData)
-            Using ms As New System.IO.MemoryStream(bytes)
-                Return System.Drawing.Image.FromStream(ms)
-            End Using
+            ' The image reads from its stream for as long as it lives, so the stream stays open.
+            Return System.Drawing.Image.FromStream(New System.IO.MemoryStream(bytes))
         End Get
     End Property
     ' Parameterless constructor for deserialization
@@ -261,9 +260,8 @@ Public Class SaveState
                 Return Nothing
             End If
             Dim bytes As Byte() = Convert.FromBase64String(ImageData)
-            Using ms As New System.IO.MemoryStream(bytes)
-                Return System.Drawing.Image.FromStream(ms)
-            End Using
+            ' The image reads from its stream for as long as it lives, so the stream stays open.
+            Return System.Drawing.Image.FromStream(New System.IO.MemoryStream(bytes))
         End Get
     End Property
 End Class
