@@ -247,34 +247,34 @@ Partial Public Class Form1
             ' ────────────────────────────────────────────────────────────────────────
             If resizingBox IsNot Nothing AndAlso resizeDirection <> GraphicsHelper.ResizeDir.None Then
 
-                ' The new edges come from raw e.X or e.Y minus panOffset, not from the logical
-                ' point used by the other branches. Every side is held to at least 20 px.
+                ' The new edges come from the logical point, as in the other branches. Every side
+                ' is held to at least 20 px, and a dragged left or top edge stops 20 px short of
+                ' the opposite edge, which stays where it is.
                 Dim r As Rectangle = resizingBox.Rect
                 Select Case resizeDirection
                     Case GraphicsHelper.ResizeDir.BottomRight
-                        r.Width = Math.Max(20, e.X - r.Left - panOffset.X)
-                        r.Height = Math.Max(20, e.Y - r.Top - panOffset.Y)
+                        r.Width = Math.Max(20, logical.X - r.Left)
+                        r.Height = Math.Max(20, logical.Y - r.Top)
                     Case GraphicsHelper.ResizeDir.BottomLeft
                         ' The right edge is saved before X moves so that it stays fixed. With
                         ' Right at 200 and the mouse at 150, X becomes 150 and Width becomes 50.
-                        ' Once the 20 px minimum takes over, X still follows the mouse: at 190 the
-                        ' width is 20 and the right edge moves to 210.
+                        ' With the mouse at 190, X stops at 180 and the width is 20.
                         Dim right As Integer = r.Right
-                        r.X = e.X - panOffset.X
+                        r.X = Math.Min(logical.X, right - 20)
                         r.Width = Math.Max(20, right - r.X)
-                        r.Height = Math.Max(20, e.Y - r.Top - panOffset.Y)
+                        r.Height = Math.Max(20, logical.Y - r.Top)
                     Case GraphicsHelper.ResizeDir.TopRight
                         ' Bottom is saved before Y moves for the same reason, so the bottom edge
                         ' stays put while the top is dragged.
                         Dim bottom As Integer = r.Bottom
-                        r.Y = e.Y - panOffset.Y
+                        r.Y = Math.Min(logical.Y, bottom - 20)
                         r.Height = Math.Max(20, bottom - r.Y)
-                        r.Width = Math.Max(20, e.X - r.Left - panOffset.X)
+                        r.Width = Math.Max(20, logical.X - r.Left)
                     Case GraphicsHelper.ResizeDir.TopLeft
                         Dim right As Integer = r.Right
                         Dim bottom As Integer = r.Bottom
-                        r.X = e.X - panOffset.X
-                        r.Y = e.Y - panOffset.Y
+                        r.X = Math.Min(logical.X, right - 20)
+                        r.Y = Math.Min(logical.Y, bottom - 20)
                         r.Width = Math.Max(20, right - r.X)
                         r.Height = Math.Max(20, bottom - r.Y)
                 End Select
