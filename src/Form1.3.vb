@@ -109,11 +109,12 @@ Partial Public Class Form1
 
         ' Preview live connector drag.
         If isConnecting AndAlso connectionSource IsNot Nothing Then
-            ' The source is the box centre plus the pan, while dst is the raw client-area mouse
-            ' position stored by MouseMove, with no pan subtracted.
+            ' Both ends are canvas points plus the pan, as the transform above expects; the mouse
+            ' position stored by MouseMove is in client pixels and is converted first.
             Dim src = connectionSource.GetCenter()
             src.Offset(panOffset)
-            Dim dst = currentMouse
+            Dim dst = ToLogical(currentMouse)
+            dst.Offset(panOffset)
             GraphicsHelper.DrawArrow(g, src, dst, Color.Gray, True, False)
         End If
 

@@ -157,6 +157,8 @@ Partial Public Class Form1
 
             Invalidate()
             ToolStripStatusLabel1.Text = "Zoom mode, editing disabled ⛔ Revert back to original size by pressing F4."
+            ' Back at 100%, the view is as F4 leaves it: untinted, with the usual status text.
+            If Not isReadOnly Then RestoreZoom()
         Else
             ' Without Ctrl, the wheel gets the default handling.
             MyBase.OnMouseWheel(e)
