@@ -233,8 +233,8 @@ Friend Module Arrange
     ' =============================
     Public Sub SafeAutoArrangeMindMap(boxes As List(Of Box), connections As List(Of Connection), Optional radiusStep As Integer = 150, Optional padding As Integer = 8)
         If boxes Is Nothing OrElse boxes.Count = 0 Then Return
-        ' ResolveOverlaps below pushes its own snapshot, so one mind-map arrange leaves two undo
-        ' entries and takes two undo calls to return to the layout before it.
+        ' ResolveOverlaps below pushes its own snapshot, which is dropped again, so one undo
+        ' returns to the layout before the mind map.
         SaveSnapshot(boxes)
 
         ' Connections missing an end are dropped; a null list itself throws here.
@@ -290,6 +290,7 @@ Friend Module Arrange
 
         ' Resolve any remaining overlaps
         ResolveOverlaps(boxes, padding)
+        undoStack.Pop()
 
         ' Shift all boxes into positive coordinates with a margin
         ExpandCanvasToFit(boxes)
@@ -432,9 +433,9 @@ Friend Module Arrange
 
         ' Find bounding box of the diagram
         Dim diagMinX As Integer = boxes.Min(Function(b) b.Position.X)
-        Dim diagMaxX As Integer = boxes.Max(Function(b) b.Position.X)
+        Dim diagMaxX As Integer = boxes.Max(Function(b) b.Position.X + b.Size.Width)
         Dim diagMinY As Integer = boxes.Min(Function(b) b.Position.Y)
-        Dim diagMaxY As Integer = boxes.Max(Function(b) b.Position.Y)
+        Dim diagMaxY As Integer = boxes.Max(Function(b) b.Position.Y + b.Size.Height)
 
         Dim diagCenterX As Integer = (diagMinX + diagMaxX) \ 2
         Dim diagCenterY As Integer = (diagMinY + diagMaxY) \ 2
