@@ -15,13 +15,13 @@ Module GraphicsHelper
     Public iconCache As New Dictionary(Of String, Image)
 
     ''' <summary>
-    ''' Sets DefaultColor as a side effect. A missing or blank setting gives LightBlue.
+    ''' Sets DefaultColor as a side effect. A missing, blank or unknown colour name gives LightBlue.
     ''' </summary>
     Function LoadDefaultColor() As Object
         Dim s As String = ConfigurationManager.AppSettings("DefaultColor")
         If Not String.IsNullOrWhiteSpace(s) Then
             DefaultColor = Color.FromName(s)
-            If DefaultColor.IsEmpty Then
+            If Not DefaultColor.IsKnownColor Then
                 DefaultColor = Color.LightBlue
             End If
         Else
@@ -75,7 +75,7 @@ Module GraphicsHelper
                     ' Stepped path through the horizontal midpoint
                     Dim midX As Integer = (fromPoint.X + toPoint.X) \ 2
                     ' These two segments use a capless pen so the arrowhead appears only at the
-                    ' final segment. That last segment always gets a cap.
+                    ' final segment. That last segment gets a cap when the connector is arrowed.
                     Dim p1 As New Point(midX, fromPoint.Y)
                     Dim p2 As New Point(midX, toPoint.Y)
                     Using p As New Pen(color, effectiveThickness)
@@ -83,13 +83,13 @@ Module GraphicsHelper
                         g.DrawLine(p, fromPoint, p1)
                         g.DrawLine(p, p1, p2)
                     End Using
-                    ' Reuse same pen config for last segment with arrow
+                    ' Reuse same pen config for last segment, with the arrow when arrowed
                     Using p2Pen As New Pen(color, effectiveThickness)
                         If dashed Then p2Pen.DashStyle = Drawing2D.DashStyle.Dash
                         Dim headW2 As Single = 7.0F * zoomFactor
                         If headW2 < 2.0F Then headW2 = 2.0F
                         If headW2 > 120.0F Then headW2 = 120.0F
-                        p2Pen.CustomEndCap = New Drawing2D.AdjustableArrowCap(headW2, headW2, True)
+                        If arrowed Then p2Pen.CustomEndCap = New Drawing2D.AdjustableArrowCap(headW2, headW2, True)
                         g.DrawLine(p2Pen, p2, toPoint)
                     End Using
 
@@ -143,8 +143,9 @@ Module GraphicsHelper
             Dim dy As Integer = target.Y - C.Y
             ' f scales the centre-to-target vector until its larger axis ratio reaches half the
             ' box. For example, a 100x50 box centred at (50,25) with target (150,25) gives f =
-            ' 0.5/1 and the point (100,25). A target on the centre makes f infinite and 0*f NaN,
-            ' so CInt throws and a Point(0,0) is returned after the message.
+            ' 0.5/1 and the point (100,25). A target on the centre gives no direction, and the
+            ' centre itself is returned.
+            If dx = 0 AndAlso dy = 0 Then Return C
             Dim f As Double = 0.5 / Math.Max(Math.Abs(dx) / r.Width, Math.Abs(dy) / r.Height)
             Dim ex As Integer = CInt(C.X + dx * f)
             Dim ey As Integer = CInt(C.Y + dy * f)
@@ -289,6 +290,11 @@ Module GraphicsHelper
         ' The radius is limited to half the shorter side. For example, a 40x20 rect with radius 15
         ' uses 10.
         Dim r As Integer = Math.Min(radius, Math.Min(rect.Width, rect.Height) \ 2)
+        ' A radius of 0, or a rect under 2 px thick, leaves no arc to draw: the corners are square.
+        If r < 1 Then
+            roundedPath.AddRectangle(rect)
+            Return roundedPath
+        End If
 
         ' The arcs run clockwise from top-left, so the figure closes correctly.
         roundedPath.AddArc(rect.Left, rect.Top, r * 2, r * 2, 180, 90)
