@@ -125,8 +125,12 @@ Partial Public Class Form1
                                      End Sub
 
         ' The window is modal, so this method returns only after it closes. When nothing matches,
-        ' the window opens with an empty grid.
+        ' the window opens with an empty grid. A closed modal window is only hidden, so it is
+        ' disposed here, with the icon and font it was given.
         resultForm.ShowDialog()
+        resultForm.Dispose()
+        resultForm.Icon.Dispose()
+        dgv.Font.Dispose()
     End Sub
 
     Private Sub Dgv_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs)
@@ -252,6 +256,8 @@ Partial Public Class Form1
     }
         extractedTextForm.Controls.Add(txt)
         extractedTextForm.ShowDialog(owner)
+        extractedTextForm.Dispose()
+        txt.Font.Dispose()
     End Sub
 
     ' Recursive helper to extract all "Text" fields from nested JSON.

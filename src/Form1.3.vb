@@ -35,7 +35,9 @@ Partial Public Class Form1
             If b.HasImage Then
                 ' For images (whether from pasted bitmap or a loaded file),
                 ' simply draw the image scaled to the box rectangle.
-                g.DrawImage(b.Image, r)
+                Using img = b.Image
+                    g.DrawImage(img, r)
+                End Using
             Else
                 Using br As New SolidBrush(b.Color)
                     Select Case b.Shape
@@ -46,9 +48,10 @@ Partial Public Class Form1
                             g.FillRectangle(br, r)
                             g.DrawRectangle(Pens.Black, r)
                         Case ShapeType.RoundedRectangle
-                            Dim path = GraphicsHelper.GetRoundedRectPath(r, b.CornerRadius)
-                            g.FillPath(br, path)
-                            g.DrawPath(Pens.Black, path)
+                            Using path = GraphicsHelper.GetRoundedRectPath(r, b.CornerRadius)
+                                g.FillPath(br, path)
+                                g.DrawPath(Pens.Black, path)
+                            End Using
                         Case ShapeType.Diamond
                             ' Integer division places each midpoint at the lower whole pixel; a
                             ' width of 101 puts the top and bottom points 50 px from the left
@@ -84,8 +87,8 @@ Partial Public Class Form1
                 End Using
 
                 ' Draw box text.
-                Dim sf As New StringFormat() With {.Alignment = b.TextAlign, .LineAlignment = StringAlignment.Center}
-                Using f As New Font(GraphicsHelper.AppFontFamily, GraphicsHelper.AppFontSize)
+                Using sf As New StringFormat() With {.Alignment = b.TextAlign, .LineAlignment = StringAlignment.Center},
+                      f As New Font(GraphicsHelper.AppFontFamily, GraphicsHelper.AppFontSize)
                     g.DrawString(b.Text, f, Brushes.Black, r, sf)
                 End Using
             End If

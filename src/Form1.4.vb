@@ -222,11 +222,15 @@ Partial Public Class Form1
             If ofd.ShowDialog() = DialogResult.OK Then
                 gBgImg = ofd.FileName
 
-                ' Image.FromFile keeps the image file open for as long as the image is in use.
+                ' Image.FromFile keeps the image file open for as long as the image is in use, so
+                ' the image it replaces is disposed, which lets go of that file.
+                Dim oldImage = BackgroundImage
                 BackgroundImage = Image.FromFile(gBgImg)
+                oldImage?.Dispose()
                 ' The layout comes from bgLayout as it stands; this menu never changes it.
                 BackgroundImageLayout = bgLayout
             End If
+            ofd.Dispose()
 
         Catch ex As Exception
             MessageBox.Show(ex.Message,
