@@ -1,13 +1,6 @@
 Option Strict On
 Option Explicit On
 
-Imports System.Data.Common
-Imports System.Data.SqlTypes
-Imports System.IO
-Imports System.Reflection.Emit
-Imports System.Security.Principal
-Imports System.Windows.Forms.VisualStyles
-Imports Newtonsoft.Json
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 

@@ -1,10 +1,5 @@
-Imports System.ComponentModel
 Imports System.Configuration
-Imports System.Drawing.Imaging
-Imports System.Drawing.Printing
 Imports System.IO
-Imports System.Runtime.CompilerServices
-Imports System.Runtime.InteropServices
 Imports System.Text
 Imports Newtonsoft.Json.Linq
 
