@@ -3,13 +3,6 @@ Imports System.Drawing.Drawing2D
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    ' Help file path
-    ' Holds current file path for save
-
-    ' Fields to track the object under right-click
-
-    ' Pan offset and selection state
-
     Private Sub Form1_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim g As Graphics = e.Graphics
         g.SmoothingMode = SmoothingMode.AntiAlias

@@ -4,8 +4,6 @@ Option Explicit On
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    'Required by the Windows Form Designer
-
     Private Sub AutoArrangeMindMapToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AutoArrangeMindMapToolStripMenuItem.Click
         Arrange.SafeAutoArrangeMindMap(boxes, connections, 200, 8) ' layouts with safe spacing
         contentChanged = True
