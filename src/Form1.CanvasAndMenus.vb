@@ -176,7 +176,7 @@ Partial Public Class Form1
             mousePos = e.Location
 
             Dim logical = ToLogical(e.Location)         ' current position on canvas
-            Dim selectedbox As Boolean
+            Dim overHandle As Boolean
 
             ' ────────────────────────────────────────────────────────────────────────
             ' 1) PAN ONLY:
@@ -335,22 +335,22 @@ Partial Public Class Form1
             End If
 
             ' Show a resize cursor when hovering over a resize handle
-            selectedbox = False
+            overHandle = False
             ' Only the first box in list order with a handle under the cursor sets the cursor. If
             ' no box has one, the default cursor is restored.
             For Each bx As Box In boxes
                 Select Case GraphicsHelper.GetResizeDirection(bx, logical)
                     Case GraphicsHelper.ResizeDir.TopLeft, GraphicsHelper.ResizeDir.BottomRight
                         Me.Cursor = Cursors.SizeNWSE
-                        selectedbox = True
+                        overHandle = True
                         Exit For
                     Case GraphicsHelper.ResizeDir.TopRight, GraphicsHelper.ResizeDir.BottomLeft
                         Me.Cursor = Cursors.SizeNESW
-                        selectedbox = True
+                        overHandle = True
                         Exit For
                 End Select
             Next
-            If Not selectedbox Then
+            If Not overHandle Then
                 Me.Cursor = Cursors.Default
             End If
         End If

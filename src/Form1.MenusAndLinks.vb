@@ -83,14 +83,14 @@ Partial Public Class Form1
                     If txt.StartsWith("@=", StringComparison.OrdinalIgnoreCase) Then
                         ' "@=120,-40" splits into "120" and "-40" and centres on (120, -40).
                         ' TryParse allows a sign and surrounding spaces, so "@=10, 20" also works.
-                        Dim simcmd = txt.Substring(2).Split(","c)
+                        Dim coords = txt.Substring(2).Split(","c)
 
                         ' Any other "@=" text, such as a wrong count or a non-number, is not
                         ' exited here and drops to the link check, where it gets the link error.
-                        If simcmd.Length = 2 Then
+                        If coords.Length = 2 Then
                             Dim x As Int32, y As Int32
 
-                            If Int32.TryParse(simcmd(0), x) AndAlso Int32.TryParse(simcmd(1), y) Then
+                            If Int32.TryParse(coords(0), x) AndAlso Int32.TryParse(coords(1), y) Then
                                 ' it’s “@=x,y”, so just centre
                                 CenterCanvasAt(New Point(x, y))
                                 Exit Sub

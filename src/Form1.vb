@@ -238,10 +238,10 @@ Partial Public Class Form1
                         ' Turns the clamped window point into canvas coordinates by removing the
                         ' pan. With the mouse at (300,200) and a pan of (50,-20), the paste anchor
                         ' is (250,220).
-                        Dim vPos As Point = New Point(mousePos.X - panOffset.X, mousePos.Y - panOffset.Y)
+                        Dim pasteAnchor As Point = New Point(mousePos.X - panOffset.X, mousePos.Y - panOffset.Y)
 
                         ' --- Compute offsets relative to first box or label ---
-                        Dim newBoxBaseIndex As New Dictionary(Of Integer, Box)
+                        Dim pastedBoxByIndex As New Dictionary(Of Integer, Box)
                         Dim baseOffsetX = 0
                         Dim baseOffsetY = 0
 
@@ -251,14 +251,14 @@ Partial Public Class Form1
                             ' keeping its layout. With the anchor at (250,220) and the first box
                             ' at (100,100), the offset is (150,120), so a second box at (140,100)
                             ' lands at (290,220).
-                            baseOffsetX = vPos.X - firstBox.Position.X
-                            baseOffsetY = vPos.Y - firstBox.Position.Y
+                            baseOffsetX = pasteAnchor.X - firstBox.Position.X
+                            baseOffsetY = pasteAnchor.Y - firstBox.Position.Y
                         ElseIf clipboardLabels.Count > 0 Then
                             ' With no boxes, the first label anchors the group instead. The label
                             ' loop uses the same offset either way.
                             Dim firstLabel = clipboardLabels(0)
-                            baseOffsetX = vPos.X - firstLabel.Position.X
-                            baseOffsetY = vPos.Y - firstLabel.Position.Y
+                            baseOffsetX = pasteAnchor.X - firstLabel.Position.X
+                            baseOffsetY = pasteAnchor.Y - firstLabel.Position.Y
                         End If
 
                         ' --- Paste boxes ---
@@ -276,7 +276,7 @@ Partial Public Class Form1
                             boxes.Add(pb)
                             ' Maps each clipboard index to its new Box. The copied connections
                             ' refer to boxes by these indexes, not by object.
-                            newBoxBaseIndex(i) = pb
+                            pastedBoxByIndex(i) = pb
                         Next
 
                         ' --- Paste labels ---
@@ -291,8 +291,8 @@ Partial Public Class Form1
                             Dim ti = obj("ToIndex").ToObject(Of Integer)()
                             ' Connections whose indexes don't match a pasted box are skipped
                             ' rather than attached to the wrong box.
-                            If newBoxBaseIndex.ContainsKey(fi) AndAlso newBoxBaseIndex.ContainsKey(ti) Then
-                                Dim conn = New Connection(newBoxBaseIndex(fi), newBoxBaseIndex(ti), boxes)
+                            If pastedBoxByIndex.ContainsKey(fi) AndAlso pastedBoxByIndex.ContainsKey(ti) Then
+                                Dim conn = New Connection(pastedBoxByIndex(fi), pastedBoxByIndex(ti), boxes)
                                 conn.Color = obj("Color").ToObject(Of Color)()
                                 conn.Style = obj("Style").ToObject(Of ConnectorStyle)()
                                 conn.Thickness = obj("Thickness").ToObject(Of Single)()

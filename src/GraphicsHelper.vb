@@ -147,10 +147,10 @@ Module GraphicsHelper
             ' centre itself is returned.
             If dx = 0 AndAlso dy = 0 Then Return C
             Dim f As Double = 0.5 / Math.Max(Math.Abs(dx) / r.Width, Math.Abs(dy) / r.Height)
-            Dim ex As Integer = CInt(C.X + dx * f)
-            Dim ey As Integer = CInt(C.Y + dy * f)
+            Dim edgeX As Integer = CInt(C.X + dx * f)
+            Dim edgeY As Integer = CInt(C.Y + dy * f)
 
-            Return New Point(ex, ey)
+            Return New Point(edgeX, edgeY)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "GetBoxEdgePoint", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
