@@ -409,16 +409,11 @@ Friend Module Arrange
     End Sub
 
     ''' <summary>
-    ''' Callers must pass a non-empty list, since Min and Max throw on an empty sequence.
+    ''' Callers must pass a non-empty list, since Min throws on an empty sequence.
     ''' </summary>
     Private Sub ExpandCanvasToFit(boxes As List(Of Box))
         Dim minX = boxes.Min(Function(b) b.Position.X)
         Dim minY = boxes.Min(Function(b) b.Position.Y)
-        Dim maxX = boxes.Max(Function(b) b.Position.X + b.Size.Width)
-        Dim maxY = boxes.Max(Function(b) b.Position.Y + b.Size.Height)
-
-        Dim neededW = maxX - minX + 200
-        Dim neededH = maxY - minY + 200
 
         ' Moves the top-left-most corner to (100, 100). Example: minX -250 gives shiftX 350.
         Dim shiftX As Integer = -minX + 100

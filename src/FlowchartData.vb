@@ -138,8 +138,8 @@ Public Class Box
         End If
 
         ' Step 1: Compute scale factors
-        Dim scaleX As Double = CDbl(newRect.Width) / oldRect.Width
-        Dim scaleY As Double = CDbl(newRect.Height) / oldRect.Height
+        Dim scaleX As Double = newRect.Width / oldRect.Width
+        Dim scaleY As Double = newRect.Height / oldRect.Height
 
         ' Step 2: Compute old and new centers
         Dim oldCenter As Point = Me.GetCenter()

@@ -112,10 +112,9 @@ Partial Public Class Form1
 
                     Try
                         ' open with default browser
-                        Dim psi2 As New ProcessStartInfo(linkUri.AbsoluteUri) With {
+                        Process.Start(New ProcessStartInfo(linkUri.AbsoluteUri) With {
                             .UseShellExecute = True
-                        }
-                        Process.Start(psi2)
+                        })
                     Catch ex As Exception
                         MessageBox.Show($"Unable to open link: {ex.Message}",
                                         "Link open error",

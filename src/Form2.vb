@@ -25,8 +25,7 @@ Public Class Form2
             IsMouseDown = True
             ' GetSnappedPoint also stores its result in the SnappedPoint field, so the red marker
             ' appears on the point just added.
-            Dim SnappedPoint = GetSnappedPoint(e.Location)
-            PolygonPoints.Add(SnappedPoint)
+            PolygonPoints.Add(GetSnappedPoint(e.Location))
             Me.Invalidate()
         End If
     End Sub
@@ -134,10 +133,8 @@ Public Class Form2
         End If
 
         If IsDrawing AndAlso SnappedPoint.HasValue Then
-            Dim pen As New Pen(Color.Gray, 1)
-            pen.DashStyle = Drawing2D.DashStyle.Dash
-            ' This Using disposes the pen created above.
-            Using p = pen
+            Using p As New Pen(Color.Gray, 1)
+                p.DashStyle = Drawing2D.DashStyle.Dash
                 If PolygonPoints.Count > 0 Then
                     g.DrawLine(p, PolygonPoints.Last(), SnappedPoint.Value)
                 End If

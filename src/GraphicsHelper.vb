@@ -17,7 +17,7 @@ Module GraphicsHelper
     ''' <summary>
     ''' Sets DefaultColor as a side effect. A missing, blank or unknown colour name gives LightBlue.
     ''' </summary>
-    Function LoadDefaultColor() As Object
+    Function LoadDefaultColor() As Color
         Dim s As String = ConfigurationManager.AppSettings("DefaultColor")
         If Not String.IsNullOrWhiteSpace(s) Then
             DefaultColor = Color.FromName(s)
