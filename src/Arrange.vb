@@ -293,7 +293,7 @@ Friend Module Arrange
         undoStack.Pop()
 
         ' Shift all boxes into positive coordinates with a margin
-        ExpandCanvasToFit(boxes)
+        ShiftToMargin(boxes)
     End Sub
 
     ' Safer Radial Layout
@@ -334,7 +334,7 @@ Friend Module Arrange
     End Sub
 
     ' =============================
-    ' OVERLAP RESOLUTION & CANVAS EXPAND
+    ' OVERLAP RESOLUTION & SHIFT TO MARGIN
     ' =============================
     Public Sub ResolveOverlaps(boxes As List(Of Box), Optional padding As Integer = 8, Optional maxIterations As Integer = 1000)
         If boxes Is Nothing OrElse boxes.Count = 0 Then Return
@@ -411,7 +411,7 @@ Friend Module Arrange
     ''' <summary>
     ''' Callers must pass a non-empty list, since Min throws on an empty sequence.
     ''' </summary>
-    Private Sub ExpandCanvasToFit(boxes As List(Of Box))
+    Private Sub ShiftToMargin(boxes As List(Of Box))
         Dim minX = boxes.Min(Function(b) b.Position.X)
         Dim minY = boxes.Min(Function(b) b.Position.Y)
 
