@@ -4,7 +4,7 @@ Public Class Form2
     Dim PolygonPoints As New List(Of Point)
     Dim PolygonColor As Color = Color.Yellow
     Dim PolygonText As String = "Custom drawing"
-    Dim PolygonShape As Integer = 4
+    Dim PolygonShape As Integer = ShapeType.Polygon
     Dim CornerRadius As Integer = 10
     Dim IsDrawing As Boolean = True
     Dim IsMouseDown As Boolean = False
