@@ -159,7 +159,7 @@ Partial Public Class Form1
                 dlg.FileName = "~FloThot" & DateTime.Now.ToString("yyyyMMddHHmmss") & ".fjson"
 
                 If dlg.ShowDialog() = DialogResult.OK Then
-                    ' delegate into your helper so all the JSON logic is in one place
+                    ' SaveFlowchart holds all the JSON logic
                     SaveFlowchart(dlg.FileName)
 
                 End If

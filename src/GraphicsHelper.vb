@@ -217,7 +217,7 @@ Module GraphicsHelper
     ''' <param name="p">Point to check</param>
     ''' <param name="p1">Segment first endpoint</param>
     ''' <param name="p2">Segment second endpoint</param>
-    ''' <param name="tolerance">Detect sensibility</param>
+    ''' <param name="tolerance">Largest distance that still counts as near</param>
     Public Function IsPointNearLine(p As Point, p1 As Point, p2 As Point, Optional tolerance As Integer = 5) As Boolean
         ' Vector math clamp projection
         Dim dx = p2.X - p1.X
